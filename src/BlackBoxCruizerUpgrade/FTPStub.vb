@@ -1,0 +1,35 @@
+Imports EnterpriseDT.Net.Ftp
+
+Namespace BlackBoxCruizerUpgrade
+
+Friend Class FTPStub
+
+    Public Shared Function GetUpgradeZipFile(ByVal foldername As String) As Boolean
+        Try
+
+            Dim f As FTPConnection
+
+            f = New FTPConnection
+            f.ServerAddress = "203.0.113.10"
+            f.ConnectMode = FTPConnectMode.ACTIVE
+            f.UserName = "YOUR_FTP_USER"
+            f.Password = "YOUR_FTP_PASSWORD"
+            f.Connect()
+            f.ServerDirectory = foldername
+
+            Dim s() As String
+
+            s = f.GetFiles()
+            If s.Length <> 0 Then
+                f.DownloadFile(BlackBoxDiskDrive & "\upgrade\upgrade.zip", "upgrade.zip")
+                Return True
+            End If
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
+
+End Class
+
+End Namespace
