@@ -13,7 +13,7 @@ Friend Module BlackBox
         On Error Resume Next
         For i = 67 To 90
             Dim Found As Boolean = False
-            Dim fname As String = Chr(i) & ":\BlackBox\PWLM.prc"
+            Dim fname As String = Chr(i) & ":/BlackBox/PWLM.prc"
             Dim filename As String = Dir(fname, FileAttribute.Normal)
             If filename <> "" Then
                 BlackBoxDiskDriveFound = True
@@ -31,7 +31,7 @@ Friend Module BlackBox
         Dim Index As Integer
 
         Try
-            FilesArray = Directory.GetFiles(BlackBoxDiskDrive & "\Upgrade")
+            FilesArray = Directory.GetFiles(BlackBoxDiskDrive & "/upgrade")
             For Index = 0 To FilesArray.Length - 1
                 File.Delete(FilesArray(Index))
             Next

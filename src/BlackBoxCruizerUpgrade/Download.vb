@@ -36,7 +36,7 @@ Public Class Download
             Try
                 ' make sure the bootinstall directory exists
                 Dim dtemp As DirectoryInfo
-                dtemp = Directory.CreateDirectory(BlackBoxDiskDrive & "\bootinstall")
+                dtemp = Directory.CreateDirectory(BlackBoxDiskDrive & "/bootinstall")
             Catch
             End Try
 
@@ -60,8 +60,8 @@ Public Class Download
             Application.DoEvents()
             Try
                 Dim zip As New C1ZipUtil()
-                zip.ExpandAllFiles(BlackBoxDiskDrive & "\upgrade\", BlackBoxDiskDrive & "\upgrade\upgrade.zip")
-                File.Delete(BlackBoxDiskDrive & "\upgrade\upgrade.zip")
+                zip.ExpandAllFiles(BlackBoxDiskDrive & "/upgrade/", BlackBoxDiskDrive & "/upgrade/upgrade.zip")
+                File.Delete(BlackBoxDiskDrive & "/upgrade/upgrade.zip")
             Catch ex As Exception
                 MsgBox("The program was unable to unzip the upgrade file.")
                 End

@@ -10,7 +10,7 @@ Friend Class FTPStub
             Dim f As FTPConnection
 
             f = New FTPConnection
-            f.ServerAddress = "203.0.113.10"
+            f.ServerAddress = My.Settings.FtpServerAddress
             f.ConnectMode = FTPConnectMode.ACTIVE
             f.UserName = "YOUR_FTP_USER"
             f.Password = "YOUR_FTP_PASSWORD"
@@ -21,7 +21,7 @@ Friend Class FTPStub
 
             s = f.GetFiles()
             If s.Length <> 0 Then
-                f.DownloadFile(BlackBoxDiskDrive & "\upgrade\upgrade.zip", "upgrade.zip")
+                f.DownloadFile(BlackBoxDiskDrive & "/upgrade/upgrade.zip", "upgrade.zip")
                 Return True
             End If
             Return True

@@ -43,6 +43,14 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("203.0.113.10")> _
+        Public ReadOnly Property FtpServerAddress() As String
+            Get
+                Return CType(Me("FtpServerAddress"), String)
+            End Get
+        End Property
     End Class
 End Namespace
 
