@@ -39,8 +39,8 @@ Public Class C1ZipEntry
     _lastModifiedTime = (t.Hour << 11) Or (t.Minute << 5) Or (t.Second \ 2)
     _lastModifiedDate = ((t.Year - 1980) << 9) Or (t.Month << 5) Or t.Day
     _method = 8
-    ' bit 11: the name is UTF-8
-    _flags = &H800 Or If(String.IsNullOrEmpty(_zipFile.Password), 0, 1)
+    ' bit 11: the name is UTF-8; bits 0 and 3: encrypted, its check byte taken from the time
+    _flags = &H800 Or If(String.IsNullOrEmpty(_zipFile.Password), 0, 9)
   End Sub
 
   Friend Sub WriteLocalHeader(ByVal s As IO.Stream)

@@ -74,8 +74,9 @@ Public Class C1ZipEntryCollection
       Dim header(11) As Byte
       src = New ZipCryptoStream(e, src)
       src.Read(header, 0, 12)
-      ' The check byte is the high byte of the CRC, or of the time as TempEntryWriter writes it.
-      If header(11) <> ((e._crc32Value >> 24) And &HFF) AndAlso header(11) <> ((e._lastModifiedTime >> 8) And &HFF) Then
+      ' The check byte is the high byte of the CRC, or of the time where flag bit 3 is set.
+      Dim check As Long = If((e._flags And 8) <> 0, e._lastModifiedTime << 16, e._crc32Value)
+      If header(11) <> ((check >> 24) And &HFF) Then
         Throw New IO.IOException(Localizer.Translate("Invalid password: can't decrypt data."))
       End If
     End If

@@ -99,11 +99,22 @@ Public Class C1ZipFile
   ' Writes the central directory at the current position (centralDirPos), then the end record,
   ' and cuts the file there.
   Friend Sub WriteCentralDir(ByVal zs As IO.Stream)
+    Dim w As New IO.BinaryWriter(zs)
+    ' An entry flagged with bit 3 (encrypted here) whose data ends here gets its data descriptor first.
+    For Each e As C1ZipEntry In entryList
+      If (e._flags And 8) <> 0 AndAlso e._localHeaderOffset + 30 + Text.Encoding.UTF8.GetByteCount(e._fileName) + e._compressedSize = centralDirPos Then
+        w.Write(&H8074B50UI)
+        w.Write(CUInt(e._crc32Value))
+        w.Write(CUInt(e._compressedSize))
+        w.Write(CUInt(e._uncompressedSize))
+        w.Flush()
+        centralDirPos = zs.Position
+      End If
+    Next
     For Each e As C1ZipEntry In entryList
       e.WriteCentralHeader(zs)
     Next
     centralDirSize = zs.Position - centralDirPos
-    Dim w As New IO.BinaryWriter(zs)
     w.Write(&H6054B50UI)
     w.Write(0UI)                  ' this disk, disk of the central directory
     w.Write(CUShort(entryList.Count))
