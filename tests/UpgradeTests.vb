@@ -28,6 +28,15 @@ Public Class UpgradeTests
   End Sub
 
   <Fact>
+  Public Sub StartMakesTheDownloadWindowWithItsButton()
+    Using form As New Download()
+      Assert.Equal("BlackBox Cruizer Upgrade", form.Text)
+      Assert.Contains(form.btnStart, form.Controls.Cast(Of Windows.Forms.Control)())
+      Assert.StartsWith("Insert BlackBox USB Stick", form.btnStart.Text)
+    End Using
+  End Sub
+
+  <Fact>
   Public Sub UpgradeFindsStickClearsItDownloadsAndUnzips()
     MakeStick()
     Assert.True(FindBB())
