@@ -63,7 +63,8 @@ Public Class ZipTests
     Dim zipPath As String = Path.Combine(dir, "bad.zip")
     zip.CompressFile(zipPath, MakeFile("c.txt", "some text that will be damaged"))
     Dim bytes() As Byte = File.ReadAllBytes(zipPath)
-    bytes(30 + "c.txt".Length + 2) = bytes(30 + "c.txt".Length + 2) Xor CByte(&H10)
+    Dim crcAt As Integer = BitConverter.ToInt32(bytes, bytes.Length - 6) + 16   ' in the central directory
+    bytes(crcAt) = bytes(crcAt) Xor CByte(1)
     File.WriteAllBytes(zipPath, bytes)
     Assert.False(zip.ExpandFile(Path.Combine(dir, "c2.txt"), zipPath))
   End Sub
