@@ -43,6 +43,9 @@ Public Class UpgradeTests
     Assert.Equal("E:", BlackBoxDiskDrive)
     Assert.True(ClearUpgradeFolder())
     Assert.Empty(Directory.GetFiles("E:/upgrade"))
+    Directory.Delete("E:/upgrade")
+    Assert.True(ClearUpgradeFolder())   ' a stick with no upgrade folder yet
+    Assert.True(Directory.Exists("E:/upgrade"))
 
     Assert.True(FTPStub.GetUpgradeZipFile("/Cruizer/Upgrade/"))
     Dim expected As New Collections.Generic.Dictionary(Of String, String)

@@ -31,6 +31,8 @@ Friend Module BlackBox
         Dim Index As Integer
 
         Try
+            ' make sure the upgrade directory exists
+            Directory.CreateDirectory(BlackBoxDiskDrive & "/upgrade")
             FilesArray = Directory.GetFiles(BlackBoxDiskDrive & "/upgrade")
             For Index = 0 To FilesArray.Length - 1
                 File.Delete(FilesArray(Index))

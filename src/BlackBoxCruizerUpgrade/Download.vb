@@ -60,7 +60,10 @@ Public Class Download
             Application.DoEvents()
             Try
                 Dim zip As New C1ZipUtil()
-                zip.ExpandAllFiles(BlackBoxDiskDrive & "/upgrade/", BlackBoxDiskDrive & "/upgrade/upgrade.zip")
+                If zip.ExpandAllFiles(BlackBoxDiskDrive & "/upgrade/", BlackBoxDiskDrive & "/upgrade/upgrade.zip") = False Then
+                    MsgBox("The program was unable to unzip the upgrade file.")
+                    End
+                End If
                 File.Delete(BlackBoxDiskDrive & "/upgrade/upgrade.zip")
             Catch ex As Exception
                 MsgBox("The program was unable to unzip the upgrade file.")
@@ -69,6 +72,8 @@ Public Class Download
 
             MsgBox("Upgraded software downloaded to your BlackBox.")
 
+        Else
+            MsgBox("The program was unable to empty the upgrade folder on your BlackBox.")
         End If
         End
     End Sub

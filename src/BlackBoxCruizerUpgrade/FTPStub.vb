@@ -5,9 +5,8 @@ Namespace BlackBoxCruizerUpgrade
 Friend Class FTPStub
 
     Public Shared Function GetUpgradeZipFile(ByVal foldername As String) As Boolean
+        Dim f As FTPConnection = Nothing
         Try
-
-            Dim f As FTPConnection
 
             f = New FTPConnection
             f.ServerAddress = My.Settings.FtpServerAddress
@@ -24,9 +23,11 @@ Friend Class FTPStub
                 f.DownloadFile(BlackBoxDiskDrive & "/upgrade/upgrade.zip", "upgrade.zip")
                 Return True
             End If
-            Return True
+            Return False
         Catch ex As Exception
             Return False
+        Finally
+            f.Close()
         End Try
     End Function
 

@@ -43,6 +43,10 @@ Public Class FTPConnection
     End If
   End Sub
 
+  Public Sub Close()
+    client.Dispose()
+  End Sub
+
 End Class
 
 End Namespace
