@@ -12,7 +12,6 @@ Friend Module BlackBox
     Public Function FindBB() As Boolean
         On Error Resume Next
         For i = 67 To 90
-            Dim Found As Boolean = False
             Dim fname As String = Chr(i) & ":/BlackBox/PWLM.prc"
             Dim filename As String = Dir(fname, FileAttribute.Normal)
             If filename <> "" Then
