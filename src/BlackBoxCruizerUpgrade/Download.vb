@@ -17,9 +17,7 @@ Public Class Download
     Private Sub btnStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStart.Click
         btnStart.Visible = False
         btnStart.Refresh()
-        Dim bFound As Boolean
-        bFound = FindBB()
-        If bFound = True Then
+        If FindBB() Then
             lblFindBB.Text = "BlackBox Found On Drive " & BlackBoxDiskDrive
             lblFindBB.Refresh()
             lblDownloadTitle.Visible = True
@@ -35,8 +33,7 @@ Public Class Download
         If ClearUpgradeFolder() Then
             Try
                 ' make sure the bootinstall directory exists
-                Dim dtemp As DirectoryInfo
-                dtemp = Directory.CreateDirectory(BlackBoxDiskDrive & "/bootinstall")
+                Directory.CreateDirectory(BlackBoxDiskDrive & "/bootinstall")
             Catch
             End Try
 
@@ -44,9 +41,7 @@ Public Class Download
                 lblDownloadTitle.Text = "Downloading upgrade. Please Wait..."
                 lblDownloadTitle.Refresh()
                 Application.DoEvents()
-                Dim btemp As Boolean
-                btemp = FTPStub.GetUpgradeZipFile("/Cruizer/Upgrade/")
-                If btemp = False Then
+                If FTPStub.GetUpgradeZipFile("/Cruizer/Upgrade/") = False Then
                     MsgBox("Unable to download the upgrade files")
                     End
                 End If
