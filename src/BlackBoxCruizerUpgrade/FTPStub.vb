@@ -16,10 +16,10 @@ Friend Class FTPStub
             f.Connect()
             f.ServerDirectory = foldername
 
-            Dim s() As String
+            Dim files() As String
 
-            s = f.GetFiles()
-            If s.Length <> 0 Then
+            files = f.GetFiles()
+            If files.Length <> 0 Then
                 f.DownloadFile(BlackBoxDiskDrive & "/upgrade/upgrade.zip", "upgrade.zip")
                 Return True
             End If
