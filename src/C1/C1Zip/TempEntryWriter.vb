@@ -8,7 +8,7 @@ Friend Class TempEntryWriter
   Private entryFileName As String
   Private tempFileName As String
   Private fileName As String
-  Private isDisposed As Boolean
+  Private isDiscarded As Boolean
 
   Friend Sub New(ByVal zf As C1ZipFile, ByVal fileName As String, ByVal entryFileName As String, ByVal memStreamMode As Boolean)
     Dim stream As System.IO.Stream
@@ -26,7 +26,7 @@ Friend Class TempEntryWriter
     Me.zf = zf
     Me.entryFileName = entryFileName
     Me.fileName = fileName    ' raw fileName (not as stored inside the zip)
-    isDisposed = False
+    isDiscarded = False
 
     ' Keep the temp stream open after the base Close, because UpdateZipFile still has to read the
     ' compressed data from it.
@@ -39,7 +39,7 @@ Friend Class TempEntryWriter
   ''' file.
   ''' </summary>
   Public Sub Discard()
-    isDisposed = True
+    isDiscarded = True
   End Sub
 
   Public Overrides Sub Close()
@@ -47,7 +47,7 @@ Friend Class TempEntryWriter
     ' they are copied.
     MyBase.Close()
     Try
-      If Not isDisposed Then
+      If Not isDiscarded Then
         BaseStream.Position = 0
         Me.UpdateZipFile()
       End If
