@@ -34,8 +34,7 @@ Class Adler32Checksum
   Private Sub Update(ByVal buf() As Byte, ByVal index As Integer, ByVal len As Integer)
     ' A zero length is valid and leaves the value unchanged.
     If buf Is Nothing OrElse index < 0 OrElse len < 0 OrElse index + len > buf.Length Then
-      Dim msg As String = C1.C1Zip.Localizer.Translate("Bad parameters in call to Adler.update.")
-      Throw New System.ArgumentException(msg)
+      Throw New System.ArgumentException(Localizer.Translate("Bad parameters in call to Adler.update."))
     End If
     ' The low 16 bits hold the byte sum s1, the high 16 bits the sum of sums s2. Example: starting
     ' from 1, byte 97 gives s1 = 98, s2 = 98, value 0x00620062.
@@ -92,7 +91,6 @@ Class Adler32Checksum
     Loop
 
     _adler = (s2 << 16) Or s1
-    Return
   End Sub
 
   Private _adler As Long = 1

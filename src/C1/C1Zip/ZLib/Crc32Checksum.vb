@@ -10,8 +10,7 @@ Class Crc32Checksum
   ''' </summary>
   Public Function UpdateChecksum(ByVal crc As Long, ByVal buf() As Byte, ByVal index As Integer, ByVal len As Integer) As Long
     If buf Is Nothing OrElse index < 0 OrElse len < 0 OrElse index + len > buf.Length Then
-      Dim msg As String = C1.C1Zip.Localizer.Translate("Bad parameters in call to CRC32.update.")
-      Throw New System.ArgumentException(msg)
+      Throw New System.ArgumentException(Localizer.Translate("Bad parameters in call to CRC32.update."))
     End If
     Dim c As Long = crc Xor &HFFFFFFFFL
     For i As Integer = index To index + len - 1
